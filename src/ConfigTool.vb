@@ -1,0 +1,34 @@
+Public Class ConfigTool
+    ''' <summary>
+    ''' 读取Web.Config的Key(当前程式)
+    ''' </summary>
+    ''' <param name="parKeyName">Key名称</param>
+    ''' <returns>值</returns>
+    ''' <remarks></remarks>
+    Public Shared Function GetAppSettingVal(ByVal parKeyName As String) As String
+        ' Reads appSettings of the running application; an absent key gives Nothing.
+        Return System.Configuration.ConfigurationManager.AppSettings(parKeyName)
+    End Function
+
+    ''' <summary>
+    ''' 读取Web.Config的Key
+    ''' </summary>
+    ''' <param name="parKeyName">Key名称</param>
+    ''' <returns>值</returns>
+    ''' <remarks></remarks>
+    Public Shared Function GetAppSettingVal(ByVal parKeyName As String, ByVal parConfigPath As String) As String
+        Return System.Configuration.ConfigurationManager.AppSettings(parKeyName)
+    End Function
+
+    ''' <summary>
+    ''' 获取所有Key
+    ''' </summary>
+    ''' <returns></returns>
+    ''' <remarks></remarks>
+    Public Shared Function GetAllAppSettings() As Collections.Specialized.NameValueCollection
+        ' Same source as GetAppSettingVal; an empty collection when no appSettings entries exist.
+        Dim TmpList As Collections.Specialized.NameValueCollection = System.Configuration.ConfigurationManager.AppSettings
+        Return TmpList
+    End Function
+
+End Class
