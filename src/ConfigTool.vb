@@ -17,7 +17,11 @@ Public Class ConfigTool
     ''' <returns>值</returns>
     ''' <remarks></remarks>
     Public Shared Function GetAppSettingVal(ByVal parKeyName As String, ByVal parConfigPath As String) As String
-        Return System.Configuration.ConfigurationManager.AppSettings(parKeyName)
+        ' Reads appSettings of the Web.config at parConfigPath; an absent key gives Nothing.
+        Dim FileMap As New System.Configuration.ExeConfigurationFileMap With {.ExeConfigFilename = parConfigPath}
+        Dim Setting As System.Configuration.KeyValueConfigurationElement = System.Configuration.ConfigurationManager.OpenMappedExeConfiguration(FileMap, System.Configuration.ConfigurationUserLevel.None).AppSettings.Settings(parKeyName)
+        If Setting Is Nothing Then Return Nothing
+        Return Setting.Value
     End Function
 
     ''' <summary>

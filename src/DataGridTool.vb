@@ -97,7 +97,7 @@ Public Class DataGridTool
     ''' <returns></returns>
     ''' <remarks></remarks>
     Public Shared Function GetHeaderCtrl(ByRef parObj As DataGrid, ByVal parCtrlName As String) As Control
-        Return ObjCtrlTool.GetCtrlVal(parObj.Controls(0).Controls(0), parCtrlName)
+        Return ObjCtrlTool.FindCtrl(parObj.Controls(0).Controls(0), parCtrlName)
     End Function
 
 #End Region

@@ -298,7 +298,7 @@ Public Class GridViewTool
                                     Try
                                         If isLoopColor = True And cidx = 0 Then
                                             myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)).Attributes.Add("rspannum", LoopLightColor)
-                                            Call ObjCtrlTool.SetCtrlAttributesVal(myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)), "style", "background-color: " & GetLoopLightColor()(LoopLightColor) & ";")
+                                            Call ObjCtrlTool.SetCtrlAttributesVal(myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)), "style", "background-color: " & GetLoopLightColor()(LoopLightColor Mod GetLoopLightColor().Length) & ";")
                                         End If
                                     Catch ex As Exception
                                         HttpContext.Current.Response.Write("<font color=red>超出索引範圍: cidx: " & cidx & " columnidx(cidx): " & columnidx(cidx) & "</font><br/>")
@@ -342,7 +342,7 @@ Public Class GridViewTool
                         If isLoopColor = True And cidx = 0 Then
                             myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)).Attributes.Add("rspannum", LoopLightColor)
 
-                            Call ObjCtrlTool.SetCtrlAttributesVal(myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)), "style", "background-color: " & GetLoopLightColor()(LoopLightColor) & ";")
+                            Call ObjCtrlTool.SetCtrlAttributesVal(myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)), "style", "background-color: " & GetLoopLightColor()(LoopLightColor Mod GetLoopLightColor().Length) & ";")
                         End If
 
                     Next
@@ -356,7 +356,8 @@ Public Class GridViewTool
 
 
     End Sub
-    Public Shared Function GetLoopLightColor() As String
+    Public Shared Function GetLoopLightColor() As String()
+        Return New String() {"#FFFFE0", "#E0FFFF", "#F0FFF0", "#FFF0F5", "#F0F8FF", "#FAFAD2"}
     End Function
 
 

@@ -129,6 +129,7 @@ Public Class ListBoxTools
                 .DataSource = parDT
                 .DataBind()
                 If parEmptyText <> Nothing Then
+                    AddItem(parCtrl.Items, parEmptyValue & "", parEmptyText, 0)
                 End If
                 If oldItem IsNot Nothing Then
                     parCtrl.SelectedIndex = -1
@@ -144,7 +145,7 @@ Public Class ListBoxTools
 
             End With
         End If
-
+        Return parCtrl.SelectedIndex
     End Function
 
     ''' <summary>

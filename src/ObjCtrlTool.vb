@@ -253,7 +253,7 @@ Public Class ObjCtrlTool
         Return GetCtrlVal(CType(FindCtrl(parParent, parCtrlName), Object))
     End Function
 
-    Public Shared Function GetCtrlVal(ByRef parObjCol As DataColumn) As ObjCtrlTool
+    Public Shared Function GetCtrlVal(ByRef parObjCol As DataColumn) As Object
         ' The column name is used as the control ID, and the search starts at the current page.
         Return GetCtrlVal(Nothing, parObjCol.ColumnName)
     End Function
