@@ -10,16 +10,20 @@ Public Class Host
     Private Shared _current As Host
 
     Public Shared Function Run(ByVal page As String, Optional ByVal query As String = "", Optional ByVal headers As String = "", Optional ByVal body As String = Nothing) As String
-        If _current Is Nothing Then
-            Dim appDir As String = Path.Combine(Path.GetTempPath(), "mywebtools-tests-" & Process.GetCurrentProcess().Id)
-            Directory.CreateDirectory(Path.Combine(appDir, "bin"))
-            File.Copy(Path.Combine(AppContext.BaseDirectory, "web", "Web.config"), Path.Combine(appDir, "Web.config"), True)
-            For Each dll As String In Directory.GetFiles(AppContext.BaseDirectory, "*.dll")
-                File.Copy(dll, Path.Combine(appDir, "bin", Path.GetFileName(dll)), True)
-            Next
-            _current = CType(ApplicationHost.CreateApplicationHost(GetType(Host), "/", appDir), Host)
-        End If
+        SyncLock GetType(Host)
+            If _current Is Nothing Then _current = Start()
+        End SyncLock
         Return _current.Serve(page, query, headers, body)
+    End Function
+
+    Private Shared Function Start() As Host
+        Dim appDir As String = Path.Combine(Path.GetTempPath(), "mywebtools-tests-" & Process.GetCurrentProcess().Id)
+        Directory.CreateDirectory(Path.Combine(appDir, "bin"))
+        File.Copy(Path.Combine(AppContext.BaseDirectory, "web", "Web.config"), Path.Combine(appDir, "Web.config"), True)
+        For Each dll As String In Directory.GetFiles(AppContext.BaseDirectory, "*.dll")
+            File.Copy(dll, Path.Combine(appDir, "bin", Path.GetFileName(dll)), True)
+        Next
+        Return CType(ApplicationHost.CreateApplicationHost(GetType(Host), "/", appDir), Host)
     End Function
 
     Public Function Serve(ByVal page As String, ByVal query As String, ByVal headers As String, ByVal body As String) As String
@@ -107,6 +111,11 @@ Public Class TestPage
         Dim name As String = Path.GetFileNameWithoutExtension(Request.FilePath)
         Dim method = GetType(TestPage).Assembly.GetTypes().Select(Function(t) t.GetMethod(name)).First(Function(m) m IsNot Nothing)
         method.Invoke(Nothing, {Me})
+    End Sub
+
+    ''' <summary>Writes the values to the response as [a|b|c], for the test to find.</summary>
+    Public Sub Out(ByVal ParamArray values As Object())
+        Response.Write("[" & String.Join("|", values) & "]")
     End Sub
 
     ''' <summary>Adds a control to the form and gives it back.</summary>
