@@ -16,3 +16,15 @@ Public Class CookiesToolTests
         Assert.DoesNotContain("absent=", response)
     End Sub
 End Class
+
+Public Class CookieSupportTests
+    Public Shared Sub SupportCookiesPage(ByVal p As TestPage)
+        p.Out(CookiesTool.SupportCookies())
+    End Sub
+
+    <Fact>
+    Public Sub CookieSupportFollowsTheBrowserCapabilities()
+        Assert.Contains("[True]", Host.Run("SupportCookiesPage.aspx", "", "User-Agent: Mozilla/5.0 (Windows; U; Windows NT 5.1; en-US; rv:1.9.0.1) Gecko/2008070208 Firefox/3.0.1"))
+        Assert.Contains("[False]", Host.Run("SupportCookiesPage.aspx", "", "User-Agent: curl/8.0"))
+    End Sub
+End Class
