@@ -86,3 +86,85 @@ Public Class GridToolsTests
         Assert.Matches("<td>A1</td><td (align=""right""|style=""text-align:right;"")>1,234.50</td><td><a href=""Detail.aspx"" target=""_blank"">View</a></td>", html)
     End Sub
 End Class
+
+Public Class GridViewToolTests
+    Private Shared Function Bind(ByVal p As TestPage, ByVal gv As GridView, ByVal ParamArray codeNames As String()) As GridView
+        p.Add(gv).DataSource = ListToolsTests.Table(codeNames)
+        gv.DataBind()
+        Return gv
+    End Function
+
+    Public Shared Sub GridViewHeaderPage(ByVal p As TestPage)
+        Dim gv As New GridView With {.AllowSorting = True, .AllowPaging = True, .AutoGenerateColumns = False}
+        gv.PagerSettings.Position = PagerPosition.Top
+        gv.Columns.Add(New ButtonField With {.Text = "Pick", .HeaderText = "Act"})
+        gv.Columns.Add(New BoundField With {.DataField = "Code", .HeaderText = "Code", .SortExpression = "Code"})
+        gv.Columns.Add(New BoundField With {.DataField = "Name", .HeaderText = "Name", .SortExpression = "Name"})
+        Bind(p, gv, "A1", "Apple", "B2", "Banana")
+        GridViewTool.DisableGridHeader(gv, 2)
+        GridViewTool.DisableRowLinkBtn(gv, 1, False)
+        p.Out(GridViewTool.GetColHeadIndex(gv, "Name"), GridViewTool.GetColHeadIndex(gv, "Price"))
+    End Sub
+
+    <Fact>
+    Public Sub GridViewHeaderLinkAndRowButtonAreDisabled()
+        Dim html As String = Host.Run("GridViewHeaderPage.aspx")
+        Assert.Contains("[2|-1]", html)
+        Assert.Contains("<a class=""aspNetDisabled"">Name</a>", html)
+        Assert.Contains("&#39;Sort$Code&#39;)"">Code</a>", html)
+        Assert.Contains("<a class=""aspNetDisabled"">Pick</a></td><td>B2", html)
+        Assert.Contains("&#39;$0&#39;)"">Pick</a></td><td>A1", html)
+    End Sub
+
+    Public Shared Sub GridViewRowSpanPage(ByVal p As TestPage)
+        Dim gv As GridView = Bind(p, New GridView, "A1", "Apple", "A1", "Apricot", "B2", "Banana", "C3", "Cherry")
+        Call New GridViewTool().GVRowSpan(gv, {0}, True, {Color.Red, Color.Blue})
+    End Sub
+
+    <Fact>
+    Public Sub GridViewEqualCellsAreMergedAndGroupsColoured()
+        Dim html As String = Host.Run("GridViewRowSpanPage.aspx")
+        Assert.Contains("<tr style=""background-color:Red;""><td rowspan=""2"">A1</td><td>Apple</td>", html)
+        Assert.Contains("<tr style=""background-color:Red;""><td>Apricot</td>", html)
+        Assert.Contains("<tr style=""background-color:Blue;""><td rowspan=""1"">B2</td>", html)
+        Assert.Contains("<tr style=""background-color:Red;""><td rowspan=""1"">C3</td>", html)
+    End Sub
+
+    Public Shared Sub RepeatFilterPage(ByVal p As TestPage)
+        Dim gv As GridView = Bind(p, New GridView, "A", "x", "A", "x", "B", "x", "B", "y", "C", "y", "D", "y", "E", "y", "F", "y", "G", "y")
+        GridViewTool.GridViewRowRepeatFilter(gv, True, True, 0)
+    End Sub
+
+    <Fact>
+    Public Sub RepeatedValuesAreMergedAndGroupsGetCyclingLightColours()
+        Dim html As String = Host.Run("RepeatFilterPage.aspx")
+        Dim colours As String() = GridViewTool.GetLoopLightColor()
+        Assert.Contains("<td rspannum=""1"" rowspan=""2"" style=""background-color: " & colours(1) & ";"">A</td><td>x</td></tr><tr><td>x</td>", html)
+        Assert.Contains("<td rspannum=""2"" rowspan=""2"" style=""background-color: " & colours(2) & ";"">B</td>", html)
+        Assert.Contains("<td rspannum=""7"" style=""background-color: " & colours(7 Mod colours.Length) & ";"">G</td>", html)
+        Assert.DoesNotContain("<font color=red>", html)
+    End Sub
+
+    Public Shared Sub RepeatFilterColumnsPage(ByVal p As TestPage)
+        Dim gv As GridView = Bind(p, New GridView, "A", "x", "A", "x", "B", "x", "B", "y")
+        GridViewTool.GridViewRowRepeatFilter(gv, False, False, 0, 1)
+        p.Out(String.Join(",", gv.Rows.Cast(Of GridViewRow).Select(Function(r) r.Cells(0).Text & "/" & r.Cells(1).Text)))
+    End Sub
+
+    <Fact>
+    Public Sub SecondColumnRunRestartsWhenTheFirstChanges()
+        Assert.Contains("[A/x,/,B/x,/y]", Host.Run("RepeatFilterColumnsPage.aspx"))
+    End Sub
+
+    Public Shared Sub EmptyGridPage(ByVal p As TestPage)
+        Dim gv As GridView = Bind(p, New GridView)
+        GridViewTool.EmptyGridShowHeader(gv)
+    End Sub
+
+    <Fact>
+    Public Sub EmptyGridStillShowsItsHeader()
+        Dim html As String = Host.Run("EmptyGridPage.aspx")
+        Assert.Contains("<th scope=""col"">Code</th><th scope=""col"">Name</th>", html)
+        Assert.DoesNotContain("<td", html)
+    End Sub
+End Class

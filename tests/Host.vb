@@ -3,7 +3,7 @@ Imports System.Web
 Imports System.Web.Hosting
 Imports System.Web.UI.HtmlControls
 
-''' <summary>The ASP.NET runtime hosted in this process (shared/HOST.md); Run answers "status, headers, blank line, body".</summary>
+''' <summary>The ASP.NET runtime hosted in this process (shared/HOST.md); Run answers "status, headers, blank line, body", with no white space between tags.</summary>
 Public Class Host
     Inherits MarshalByRefObject
 
@@ -31,7 +31,7 @@ Public Class Host
             Dim request As New Request(page, query, writer, headers, body)
             HttpRuntime.ProcessRequest(request)
             request.Done.WaitOne(30000)
-            Return request.Status & vbLf & request.ResponseHeaders.ToString() & vbLf & writer.ToString()
+            Return request.Status & vbLf & request.ResponseHeaders.ToString() & vbLf & Text.RegularExpressions.Regex.Replace(writer.ToString(), ">\s+<", "><")
         End Using
     End Function
 
