@@ -108,7 +108,7 @@ Public Class TestPage
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)
         MyBase.OnLoad(e)
-        Dim name As String = Path.GetFileNameWithoutExtension(Request.FilePath)
+        Dim name As String = Path.GetFileNameWithoutExtension(Request.CurrentExecutionFilePath)
         Dim method = GetType(TestPage).Assembly.GetTypes().Select(Function(t) t.GetMethod(name)).First(Function(m) m IsNot Nothing)
         method.Invoke(Nothing, {Me})
     End Sub
