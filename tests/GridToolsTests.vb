@@ -12,7 +12,7 @@ Public Class GridToolsTests
         End Sub
     End Class
 
-    Private Shared Function Bind(Of T As WebControl)(ByVal p As TestPage, ByVal grid As T, ByVal ParamArray codeNames As String()) As T
+    Friend Shared Function Bind(Of T As WebControl)(ByVal p As TestPage, ByVal grid As T, ByVal ParamArray codeNames As String()) As T
         CObj(p.Add(grid)).DataSource = ListToolsTests.Table(codeNames)
         grid.DataBind()
         Return grid
@@ -88,19 +88,13 @@ Public Class GridToolsTests
 End Class
 
 Public Class GridViewToolTests
-    Private Shared Function Bind(ByVal p As TestPage, ByVal gv As GridView, ByVal ParamArray codeNames As String()) As GridView
-        p.Add(gv).DataSource = ListToolsTests.Table(codeNames)
-        gv.DataBind()
-        Return gv
-    End Function
-
     Public Shared Sub GridViewHeaderPage(ByVal p As TestPage)
         Dim gv As New GridView With {.AllowSorting = True, .AllowPaging = True, .AutoGenerateColumns = False}
         gv.PagerSettings.Position = PagerPosition.Top
         gv.Columns.Add(New ButtonField With {.Text = "Pick", .HeaderText = "Act"})
         gv.Columns.Add(New BoundField With {.DataField = "Code", .HeaderText = "Code", .SortExpression = "Code"})
         gv.Columns.Add(New BoundField With {.DataField = "Name", .HeaderText = "Name", .SortExpression = "Name"})
-        Bind(p, gv, "A1", "Apple", "B2", "Banana")
+        GridToolsTests.Bind(p, gv, "A1", "Apple", "B2", "Banana")
         GridViewTool.DisableGridHeader(gv, 2)
         GridViewTool.DisableRowLinkBtn(gv, 1, False)
         p.Out(GridViewTool.GetColHeadIndex(gv, "Name"), GridViewTool.GetColHeadIndex(gv, "Price"))
@@ -117,7 +111,7 @@ Public Class GridViewToolTests
     End Sub
 
     Public Shared Sub GridViewRowSpanPage(ByVal p As TestPage)
-        Dim gv As GridView = Bind(p, New GridView, "A1", "Apple", "A1", "Apricot", "B2", "Banana", "C3", "Cherry")
+        Dim gv As GridView = GridToolsTests.Bind(p, New GridView, "A1", "Apple", "A1", "Apricot", "B2", "Banana", "C3", "Cherry")
         Call New GridViewTool().GVRowSpan(gv, {0}, True, {Color.Red, Color.Blue})
     End Sub
 
@@ -131,7 +125,7 @@ Public Class GridViewToolTests
     End Sub
 
     Public Shared Sub RepeatFilterPage(ByVal p As TestPage)
-        Dim gv As GridView = Bind(p, New GridView, "A", "x", "A", "x", "B", "x", "B", "y", "C", "y", "D", "y", "E", "y", "F", "y", "G", "y")
+        Dim gv As GridView = GridToolsTests.Bind(p, New GridView, "A", "x", "A", "x", "B", "x", "B", "y", "C", "y", "D", "y", "E", "y", "F", "y", "G", "y")
         GridViewTool.GridViewRowRepeatFilter(gv, True, True, 0)
     End Sub
 
@@ -146,7 +140,7 @@ Public Class GridViewToolTests
     End Sub
 
     Public Shared Sub RepeatFilterColumnsPage(ByVal p As TestPage)
-        Dim gv As GridView = Bind(p, New GridView, "A", "x", "A", "x", "B", "x", "B", "y")
+        Dim gv As GridView = GridToolsTests.Bind(p, New GridView, "A", "x", "A", "x", "B", "x", "B", "y")
         GridViewTool.GridViewRowRepeatFilter(gv, False, False, 0, 1)
         p.Out(String.Join(",", gv.Rows.Cast(Of GridViewRow).Select(Function(r) r.Cells(0).Text & "/" & r.Cells(1).Text)))
     End Sub
@@ -157,7 +151,7 @@ Public Class GridViewToolTests
     End Sub
 
     Public Shared Sub EmptyGridPage(ByVal p As TestPage)
-        Dim gv As GridView = Bind(p, New GridView)
+        Dim gv As GridView = GridToolsTests.Bind(p, New GridView)
         GridViewTool.EmptyGridShowHeader(gv)
     End Sub
 
