@@ -265,7 +265,7 @@ Public Class SessionTool
 	''' <param name="parSession">要檢察的Session</param>
 	''' <param name="parReturnUrl">轉到的目標頁面</param>
     Public Shared Sub CheckSession(ByRef parWebPage As Object, ByVal parSession As Object, Optional ByVal parReturnUrl As String = "~/Default.aspx")
-        If parSession Is Nothing OrElse parSession & "" = "" Then
+        If parSession Is Nothing OrElse Convert.ToString(parSession) = "" Then
             Dim veriReturnUrl As String = ""
             veriReturnUrl = parReturnUrl
             parWebPage.Response.Redirect(veriReturnUrl)
@@ -280,7 +280,7 @@ Public Class srvVariables
     Public Shared Function GetIP4Address() As String
         Dim IP4Address As String = String.Empty
 
-        For Each IPA As System.Net.IPAddress In System.Net.Dns.GetHostAddresses(HttpContext.Current.Request.UserHostAddress)
+        For Each IPA As System.Net.IPAddress In System.Net.Dns.GetHostAddresses(HttpContext.Current.Request.ServerVariables("LOCAL_ADDR"))
 
             If IPA.AddressFamily = System.Net.Sockets.AddressFamily.InterNetwork Then
 
@@ -315,7 +315,7 @@ Public Class srvVariables
     Public Shared Function GetIP6Address() As String
         Dim IP6Address As String = String.Empty
 
-        For Each IPA As System.Net.IPAddress In System.Net.Dns.GetHostAddresses(HttpContext.Current.Request.UserHostAddress)
+        For Each IPA As System.Net.IPAddress In System.Net.Dns.GetHostAddresses(HttpContext.Current.Request.ServerVariables("LOCAL_ADDR"))
 
             If IPA.AddressFamily = System.Net.Sockets.AddressFamily.InterNetworkV6 Then
 
@@ -396,15 +396,15 @@ End Class
 Public Class UploadTool
 ''' <summary>檢察上傳文件名 (文件名只能包含字母數字和點好, 不得含其他字符)</summary>
 	''' <param name="parFileName">文件名</param>
-	''' <returns>文件名含有字母數字以外的字符時返回True, 否則返回False</returns>
+	''' <returns>文件名含有字母數字和點以外的字符時返回True, 否則返回False</returns>
     Public Shared Function CheckUploadFileName(ByVal parFileName As String) As Boolean
-        Return System.Text.RegularExpressions.Regex.IsMatch(parFileName, "[\W_]+")
+        Return System.Text.RegularExpressions.Regex.IsMatch(parFileName, "[\W_-[.]]+")
     End Function
 ''' <summary>返回過濾上傳文件名之後的文件名</summary>
 	''' <param name="parFileName">文件名</param>
 	''' <returns>會自動去除不合規則的字符</returns>
     Public Shared Function FilterFileName(ByVal parFileName As String) As String
-        Dim veriReturnStr As String = System.Text.RegularExpressions.Regex.Replace(parFileName, "[\W_]+", "")
+        Dim veriReturnStr As String = System.Text.RegularExpressions.Regex.Replace(parFileName, "[\W_-[.]]+", "")
         Return veriReturnStr
     End Function
 

@@ -70,6 +70,9 @@ Public Class Host
         Public Overrides Function GetUnknownRequestHeaders() As String()()
             Return _headers.Where(Function(h) GetKnownRequestHeaderIndex(h.Key) < 0).Select(Function(h) New String() {h.Key, h.Value}).ToArray()
         End Function
+        Public Overrides Function GetRemoteAddress() As String
+            Return If(_headers.ContainsKey("Remote-Addr"), _headers("Remote-Addr"), MyBase.GetRemoteAddress())
+        End Function
         Public Overrides Function GetPreloadedEntityBody() As Byte()
             Return _body
         End Function
