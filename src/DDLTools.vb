@@ -43,7 +43,7 @@ Public Class DDLTools
         ' AddItem returns the index of an existing item with this value instead of adding a
         ' duplicate.
         Dim TmpIdx As Integer = AddItem(Items, Value, Text, AddIdx)
-        If TmpIdx > 0 Then Items(TmpIdx).Selected = True
+        If TmpIdx >= 0 Then Items(TmpIdx).Selected = True
         Return TmpIdx
     End Function
 

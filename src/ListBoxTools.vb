@@ -201,12 +201,12 @@ Public Class ListBoxTools
     End Function
 
     ''' <summary>
-    ''' Only an index above 0 is marked Selected; an item at index 0 is returned but left unmarked.
+    ''' The item with this value, added first if it is missing, is marked Selected and its index returned.
     ''' </summary>
     Public Shared Function SetCtrlVal(ByRef Items As WebControls.ListItemCollection, ByVal Value As String, Optional ByVal Text As String = Nothing, Optional ByVal AddIdx As Integer = -1) As Integer
         Dim tempIndex As Integer
         tempIndex = AddItem(Items, Value, Text, AddIdx)
-        If tempIndex > 0 Then
+        If tempIndex >= 0 Then
             Items(tempIndex).Selected = True
         End If
         Return tempIndex

@@ -42,6 +42,8 @@ Public Class ListToolsTests
         Assert.Equal(1, DDLTools.SetDDLVal(ddl, "B"))
         Assert.Equal("B", ddl.SelectedValue)
         Assert.Equal(2, DDLTools.FindIndex(ddl.Items, "C"))
+        Assert.Equal(0, DDLTools.SetDDLVal(ddl.Items, "A"))
+        Assert.True(ddl.Items(0).Selected)
         Assert.Equal("A=A,B=B,C=Cherry", Values(ddl.Items))
     End Sub
 
@@ -106,7 +108,7 @@ Public Class ListToolsTests
         Assert.Equal(1, ListBoxTools.SetCtrlVal(lb.Items, "B2", "Banana"))
         Assert.True(lb.Items(1).Selected)
         Assert.Equal(0, ListBoxTools.SetCtrlVal(lb.Items, "A1"))
-        Assert.False(lb.Items(0).Selected)
+        Assert.True(lb.Items(0).Selected)
         Assert.Equal(1, ListBoxTools.FindIndexByValue(lb.Items, "B2"))
         Assert.Equal(0, ListBoxTools.FindIndexByText(lb.Items, "Apple"))
     End Sub
