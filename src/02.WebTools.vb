@@ -12,11 +12,11 @@ Public Class UrlTool
     Public Shared Function GetStringTypeUrlParams() As NameValueCollection
         Dim objNWCUrlParams As New NameValueCollection
         Dim arrUrlTemp As String()
-        Dim strUrlParamsTemp As String = HttpUtility.UrlDecode(System.Web.HttpContext.Current.Request.QueryString.ToString(), System.Text.Encoding.UTF8)
+        Dim strUrlParamsTemp As String = System.Web.HttpContext.Current.Request.ServerVariables("QUERY_STRING")
 
         arrUrlTemp = strUrlParamsTemp.Split("&")
         For Each strUrlTemp As String In arrUrlTemp
-            If strUrlTemp.Contains("=") = True Then objNWCUrlParams.Add(strUrlTemp.Split("=")(0), strUrlTemp.Split("=")(1))
+            If strUrlTemp.Contains("=") = True Then objNWCUrlParams.Add(HttpUtility.UrlDecode(strUrlTemp.Split({"="c}, 2)(0), System.Text.Encoding.UTF8), HttpUtility.UrlDecode(strUrlTemp.Split({"="c}, 2)(1), System.Text.Encoding.UTF8))
         Next
 
         Return objNWCUrlParams
@@ -24,7 +24,7 @@ Public Class UrlTool
 
 
     Public Shared Function RemoveQueryParam1(ByVal parUrl As String, ByVal parParamName As String) As String
-        Dim str As String = System.Text.RegularExpressions.Regex.Replace(parUrl, "[?&]" + parParamName + "=[^&]*[&]{0,1}", _
+        Dim str As String = System.Text.RegularExpressions.Regex.Replace(parUrl, "[?&]" + System.Text.RegularExpressions.Regex.Escape(parParamName) + "=[^&]*[&]{0,1}", _
             Function(o As System.Text.RegularExpressions.Match) _
                 (If(o.Value.StartsWith("?") AndAlso o.Value.EndsWith("&"), "?", "") +
                 If(o.Value.StartsWith("&") AndAlso o.Value.EndsWith("&"), "&", "")))
@@ -40,7 +40,7 @@ Public Class UrlTool
         Dim query As NameValueCollection = Web.HttpUtility.ParseQueryString(objUri.Query)
         query.Remove(key)
 
-        Return String.Concat(url.Substring(0, url.IndexOf("?") + If(query.Count > 0, 1, 0)), String.Join("&", query.Cast(Of String).Select(Function(k) String.Format("{0}={1}", k, Web.HttpUtility.UrlEncode(query(k))))))
+        Return String.Concat(url.Substring(0, url.IndexOf("?") + If(query.Count > 0, 1, 0)), String.Join("&", query.Cast(Of String).Select(Function(k) String.Format("{0}={1}", k, Web.HttpUtility.UrlEncode(query(k))))), objUri.Fragment)
     End Function
 
 
@@ -622,7 +622,7 @@ Public Class WebMsgBox
     Private Sub New()
     End Sub
 
-    Private Shared m_executingPages As Hashtable
+    Private Shared m_executingPages As Hashtable = Hashtable.Synchronized(New Hashtable)
 
     Private Shared Sub ExecutingPage_Unload(ByVal sender As Object, ByVal e As EventArgs)
         If Not (m_executingPages Is Nothing) Then

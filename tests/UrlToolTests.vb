@@ -22,6 +22,7 @@ Public Class UrlToolTests
     <Fact>
     Public Sub QueryParamsAreDecodedAndRemoved()
         Assert.Contains("[2|王 小明|Taipei]", Host.Run("QueryParamsPage.aspx", "name=%E7%8E%8B+%E5%B0%8F%E6%98%8E&city=Taipei"))
+        Assert.Contains("[2|a&b=c|YWI=]", Host.Run("QueryParamsPage.aspx", "name=a%26b%3Dc&city=YWI="))
         Assert.Equal("http://x/p.aspx?a=1&c=3", UrlTool.RemoveQueryParam1("http://x/p.aspx?a=1&b=2&c=3", "b"))
         Assert.Equal("http://x/p.aspx?c=3", UrlTool.RemoveQueryParam1("http://x/p.aspx?b=2&c=3", "b"))
         Assert.Equal("http://x/p.aspx?a=1", UrlTool.RemoveQueryParam1("http://x/p.aspx?a=1&b=2", "b"))
