@@ -65,8 +65,8 @@ Public Class GridViewTool
     ''' <remarks></remarks>
     Public Shared Sub DisableGridHeader(ByRef parGrid As System.Web.UI.WebControls.GridView, _
                     Optional ByVal parColIndex As Integer = -1)
-        ' The second child of the grid's first control is taken as the header row.
-        Dim ctrlHeaderRow As Control = parGrid.Controls(0).Controls(1)
+        ' The grid's header row, wherever its pager rows put it.
+        Dim ctrlHeaderRow As Control = parGrid.HeaderRow
         For i = 0 To ctrlHeaderRow.Controls.Count - 1
             ' When a column index is given, the loop runs once for that column only and then
             ' exits.
@@ -226,7 +226,7 @@ Public Class GridViewTool
                 Next
 
                 For Each dr In myTable.Rows
-                    ridx = dr.DataItemIndex
+                    ridx = dr.RowIndex
 
                     For cidx = 0 To columnidx.Length - 1
 
@@ -321,7 +321,7 @@ Public Class GridViewTool
                 Next
                 ' The last run has no later change to close it, so it is merged here, through the
                 ' final row inclusive.
-                If isRowSpan AndAlso ridx > 1 Then
+                If isRowSpan AndAlso ridx > 0 Then
                     For cidx = 0 To UBound(columnidx)
                         If vals_rcnt(cidx) > 1 Then
                             If IsShowTxt Then
@@ -349,7 +349,7 @@ Public Class GridViewTool
                 End If
             End If
         Catch ex As Exception
-            ' Any failure is shown in a message box with the data item index reached, and is not
+            ' Any failure is shown in a message box with the row index reached, and is not
             ' rethrown.
             WebMsgBox.Show("GridViewColumnRepeatFilter(" & ridx & "):" & ex.Message)
         End Try

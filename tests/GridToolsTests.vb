@@ -89,7 +89,7 @@ End Class
 
 Public Class GridViewToolTests
     Public Shared Sub GridViewHeaderPage(ByVal p As TestPage)
-        Dim gv As New GridView With {.AllowSorting = True, .AllowPaging = True, .AutoGenerateColumns = False}
+        Dim gv As New GridView With {.AllowSorting = True, .AllowPaging = p.Request("plain") Is Nothing, .AutoGenerateColumns = False}
         gv.PagerSettings.Position = PagerPosition.Top
         gv.Columns.Add(New ButtonField With {.Text = "Pick", .HeaderText = "Act"})
         gv.Columns.Add(New BoundField With {.DataField = "Code", .HeaderText = "Code", .SortExpression = "Code"})
@@ -108,6 +108,7 @@ Public Class GridViewToolTests
         Assert.Contains("&#39;Sort$Code&#39;)"">Code</a>", html)
         Assert.Contains("<a class=""aspNetDisabled"">Pick</a></td><td>B2", html)
         Assert.Contains("&#39;$0&#39;)"">Pick</a></td><td>A1", html)
+        Assert.Contains("<a class=""aspNetDisabled"">Name</a>", Host.Run("GridViewHeaderPage.aspx", "plain=1"))
     End Sub
 
     Public Shared Sub GridViewRowSpanPage(ByVal p As TestPage)
