@@ -111,9 +111,7 @@ Public Class ObjCtrlTool
         SetCtrlToolTip(FindControl(parCtrlName), parVal)
     End Sub
     Public Shared Sub SetControlToolTip(ByVal parParent As Object, ByVal parCtrlName As String, ByVal parVal As Object)
-        ' This overload looks up with FindCtrl, so only the parent's own naming container is
-        ' searched, not nested ones.
-        SetCtrlToolTip(FindCtrl(parParent, parCtrlName), parVal)
+        SetCtrlToolTip(FindControl(parParent, parCtrlName), parVal)
     End Sub
 
     Public Shared Function GetControlVal(ByVal parCtrlName As String) As Object
