@@ -10,25 +10,24 @@ Public Class UrlTool
     '***** 取得Url傳值的組 *****
     '******************************
     Public Shared Function GetStringTypeUrlParams() As NameValueCollection
-        Dim objNWCUrlParams As New NameValueCollection
+        Dim objNVCUrlParams As New NameValueCollection
         Dim arrUrlTemp As String()
         Dim strUrlParamsTemp As String = System.Web.HttpContext.Current.Request.ServerVariables("QUERY_STRING")
 
         arrUrlTemp = strUrlParamsTemp.Split("&")
         For Each strUrlTemp As String In arrUrlTemp
-            If strUrlTemp.Contains("=") = True Then objNWCUrlParams.Add(HttpUtility.UrlDecode(strUrlTemp.Split({"="c}, 2)(0), System.Text.Encoding.UTF8), HttpUtility.UrlDecode(strUrlTemp.Split({"="c}, 2)(1), System.Text.Encoding.UTF8))
+            If strUrlTemp.Contains("=") = True Then objNVCUrlParams.Add(HttpUtility.UrlDecode(strUrlTemp.Split({"="c}, 2)(0), System.Text.Encoding.UTF8), HttpUtility.UrlDecode(strUrlTemp.Split({"="c}, 2)(1), System.Text.Encoding.UTF8))
         Next
 
-        Return objNWCUrlParams
+        Return objNVCUrlParams
     End Function
 
 
     Public Shared Function RemoveQueryParam1(ByVal parUrl As String, ByVal parParamName As String) As String
-        Dim str As String = System.Text.RegularExpressions.Regex.Replace(parUrl, "[?&]" + System.Text.RegularExpressions.Regex.Escape(parParamName) + "=[^&]*[&]{0,1}", _
+        Return System.Text.RegularExpressions.Regex.Replace(parUrl, "[?&]" + System.Text.RegularExpressions.Regex.Escape(parParamName) + "=[^&]*[&]{0,1}", _
             Function(o As System.Text.RegularExpressions.Match) _
                 (If(o.Value.StartsWith("?") AndAlso o.Value.EndsWith("&"), "?", "") +
                 If(o.Value.StartsWith("&") AndAlso o.Value.EndsWith("&"), "&", "")))
-        Return str
     End Function
 
 
