@@ -628,15 +628,14 @@ Public Class WebMsgBox
             Dim objQueue As Queue = DirectCast(m_executingPages(HttpContext.Current.Handler), Queue)
             If Not (objQueue Is Nothing) Then
                 Dim str As New System.Text.StringBuilder
-                Dim i As Integer = objQueue.Count
                 str.Append("<script language='javascript'>")
 
                 Dim sMessage As String = ""
-                While System.Math.Max(System.Threading.Interlocked.Decrement(i), i + 1) > 0
+                For i As Integer = 1 To objQueue.Count
                     sMessage = CStr(objQueue.Dequeue())
                     sMessage = Trim(sMessage & "").Replace("\", "\\").Replace(vbCrLf, "\n").Replace("""", "\""").Replace("'", "\'")
                     str.Append("alert( """ & sMessage & """ );")
-                End While
+                Next
                 str.Append("</script>")
                 m_executingPages.Remove(HttpContext.Current.Handler)
 
