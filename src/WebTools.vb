@@ -645,9 +645,6 @@ Public Class WebMsgBox
     End Sub
 
     Public Shared Sub Show(ByVal sMessage As String)
-        If m_executingPages Is Nothing Then
-            m_executingPages = New Hashtable
-        End If
         If Not m_executingPages.Contains(HttpContext.Current.Handler) Then
             Dim objPage As Page = CType(HttpContext.Current.Handler, Page)
             If Not (objPage Is Nothing) Then
@@ -669,9 +666,6 @@ Public Class WebMsgBox
 
 
     Public Shared Sub Show(ByVal sMessage As String, ByVal parMyMsgNo As Integer)
-        If m_executingPages Is Nothing Then
-            m_executingPages = New Hashtable
-        End If
         If Not m_executingPages.Contains(HttpContext.Current.Handler) Then
             Dim objPage As Page = CType(HttpContext.Current.Handler, Page)
             If Not (objPage Is Nothing) Then
@@ -687,9 +681,6 @@ Public Class WebMsgBox
     End Sub
 
     Public Shared Sub Show(ByVal sMessage As String, ByVal parMyMsgNo As Integer, ByVal parSqlCn As System.Data.SqlClient.SqlConnection)
-        If m_executingPages Is Nothing Then
-            m_executingPages = New Hashtable
-        End If
         If Not m_executingPages.Contains(HttpContext.Current.Handler) Then
             Dim objPage As Page = CType(HttpContext.Current.Handler, Page)
             If Not (objPage Is Nothing) Then
