@@ -31,8 +31,7 @@ Public Class ConfigTool
     ''' <remarks></remarks>
     Public Shared Function GetAllAppSettings() As Collections.Specialized.NameValueCollection
         ' Same source as GetAppSettingVal; an empty collection when no appSettings entries exist.
-        Dim TmpList As Collections.Specialized.NameValueCollection = System.Configuration.ConfigurationManager.AppSettings
-        Return TmpList
+        Return System.Configuration.ConfigurationManager.AppSettings
     End Function
 
 End Class

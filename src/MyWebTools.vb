@@ -266,9 +266,7 @@ Public Class SessionTool
 	''' <param name="parReturnUrl">轉到的目標頁面</param>
     Public Shared Sub CheckSession(ByRef parWebPage As Object, ByVal parSession As Object, Optional ByVal parReturnUrl As String = "~/Default.aspx")
         If parSession Is Nothing OrElse Convert.ToString(parSession) = "" Then
-            Dim veriReturnUrl As String = ""
-            veriReturnUrl = parReturnUrl
-            parWebPage.Response.Redirect(veriReturnUrl)
+            parWebPage.Response.Redirect(parReturnUrl)
         End If
     End Sub
 
@@ -404,8 +402,7 @@ Public Class UploadTool
 	''' <param name="parFileName">文件名</param>
 	''' <returns>會自動去除不合規則的字符</returns>
     Public Shared Function FilterFileName(ByVal parFileName As String) As String
-        Dim veriReturnStr As String = System.Text.RegularExpressions.Regex.Replace(parFileName, "[\W_-[.]]+", "")
-        Return veriReturnStr
+        Return System.Text.RegularExpressions.Regex.Replace(parFileName, "[\W_-[.]]+", "")
     End Function
 
 End Class
