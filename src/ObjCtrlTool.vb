@@ -199,10 +199,10 @@ Public Class ObjCtrlTool
     End Function
 
     Public Shared Function GetCtrlToolTip(ByVal parCtrlName As String) As String
-        Return GetCtrlToolTip(CType(FindCtrl(parCtrlName), Object))
+        Return GetCtrlToolTip(FindCtrl(parCtrlName))
     End Function
     Public Shared Function GetCtrlToolTip(ByVal parParent As Object, ByVal parCtrlName As String) As String
-        Return GetCtrlToolTip(CType(FindCtrl(parParent, parCtrlName), Object))
+        Return GetCtrlToolTip(FindCtrl(parParent, parCtrlName))
     End Function
     ''' <summary>
     ''' ToolTip is tried first, then Title. Returns Nothing when the control is missing or has
@@ -223,10 +223,10 @@ Public Class ObjCtrlTool
     End Function
 
     Public Shared Sub SetCtrlToolTip(ByVal parCtrlName As String, ByVal parVal As Object)
-        SetCtrlToolTip(CType(FindCtrl(parCtrlName), Object), parVal)
+        SetCtrlToolTip(FindCtrl(parCtrlName), parVal)
     End Sub
     Public Shared Sub SetCtrlToolTip(ByVal parParent As Object, ByVal parCtrlName As String, ByVal parVal As Object)
-        SetCtrlToolTip(CType(FindCtrl(parParent, parCtrlName), Object), parVal)
+        SetCtrlToolTip(FindCtrl(parParent, parCtrlName), parVal)
     End Sub
     ''' <summary>
     ''' Both members are attempted independently, so a control exposing both gets both set.
@@ -245,10 +245,10 @@ Public Class ObjCtrlTool
     End Sub
 
     Public Shared Function GetCtrlVal(ByVal parCtrlName As String) As Object
-        Return GetCtrlVal(CType(FindCtrl(parCtrlName), Object))
+        Return GetCtrlVal(FindCtrl(parCtrlName))
     End Function
     Public Shared Function GetCtrlVal(ByVal parParent As Object, ByVal parCtrlName As String) As Object
-        Return GetCtrlVal(CType(FindCtrl(parParent, parCtrlName), Object))
+        Return GetCtrlVal(FindCtrl(parParent, parCtrlName))
     End Function
 
     Public Shared Function GetCtrlVal(ByRef parObjCol As DataColumn) As Object
@@ -287,7 +287,7 @@ Public Class ObjCtrlTool
     End Function
 
     Public Shared Sub SetCtrlVal(ByRef parParent As Object, ByVal parCtrlName As String, ByVal parCtrlVal As Object)
-        SetCtrlVal(CType(FindCtrl(parParent, parCtrlName), Object), parCtrlVal)
+        SetCtrlVal(FindCtrl(parParent, parCtrlName), parCtrlVal)
     End Sub
     Public Shared Sub SetCtrlVal(ByVal parCtrlName As String, ByVal parCtrlVal As Object)
         Dim tmpCtrl As Object : tmpCtrl = Nothing
@@ -379,14 +379,14 @@ Public Class ObjCtrlTool
     End Sub
 
     Public Shared Function GetCtrlEnabled(ByVal parParent As Object, ByVal parCtrlName As String) As Boolean
-        Return GetCtrlEnabled(CType(FindCtrl(parParent, parCtrlName), Object))
+        Return GetCtrlEnabled(FindCtrl(parParent, parCtrlName))
     End Function
     Public Shared Function GetCtrlEnabled(ByVal parCtrlName As String) As Boolean
         Return GetCtrlEnabled(Nothing, parCtrlName)
     End Function
 
     Public Shared Sub SetCtrlEnabled(ByVal parParent As Object, ByVal parCtrlName As String, ByVal parCtrlEnabled As Boolean)
-        SetCtrlEnabled(CType(FindCtrl(parParent, parCtrlName), Object), parCtrlEnabled)
+        SetCtrlEnabled(FindCtrl(parParent, parCtrlName), parCtrlEnabled)
     End Sub
     Public Shared Sub SetCtrlEnabled(ByVal parCtrlName As String, ByVal parCtrlEnabled As Boolean)
         SetCtrlEnabled(Nothing, parCtrlName, parCtrlEnabled)
@@ -428,7 +428,7 @@ Public Class ObjCtrlTool
     End Sub
 
     Public Shared Sub SetCtrlVisible(ByVal parParent As Object, ByVal parCtrlName As String, ByVal parCtrlVisible As Boolean)
-        SetCtrlVisible(CType(FindCtrl(parParent, parCtrlName), Object), parCtrlVisible)
+        SetCtrlVisible(FindCtrl(parParent, parCtrlName), parCtrlVisible)
     End Sub
     Public Shared Sub SetCtrlVisible(ByVal parCtrlName As String, ByVal parCtrlVisible As Boolean)
         SetCtrlVisible(Nothing, parCtrlName, parCtrlVisible)
@@ -462,10 +462,10 @@ Public Class ObjCtrlTool
     End Function
 
     Public Shared Function GetCtrlAttributesVal(ByVal parCtrlName As String, ByVal parCtrlAttributesName As String) As Object
-        Return GetCtrlAttributesVal(CType(FindCtrl(parCtrlName), Object), parCtrlAttributesName)
+        Return GetCtrlAttributesVal(FindCtrl(parCtrlName), parCtrlAttributesName)
     End Function
     Public Shared Function GetCtrlAttributesVal(ByVal parParent As Object, ByVal parCtrlName As String, ByVal parCtrlAttributesName As String) As Object
-        Return GetCtrlAttributesVal(CType(FindCtrl(parParent, parCtrlName), Object), parCtrlAttributesName)
+        Return GetCtrlAttributesVal(FindCtrl(parParent, parCtrlName), parCtrlAttributesName)
     End Function
     Public Shared Function GetCtrlAttributesVal(ByRef parObjCol As DataColumn, ByVal parCtrlAttributesName As String) As Object
         Return GetCtrlAttributesVal(Nothing, parObjCol.ColumnName, parCtrlAttributesName)
@@ -482,7 +482,7 @@ Public Class ObjCtrlTool
     End Function
 
     Public Shared Sub SetCtrlAttributesVal(ByVal parParent As Object, ByVal parCtrlName As String, ByVal parCtrlAttributesName As String, ByVal parCtrlAttributesVal As String)
-        SetCtrlAttributesVal(CType(FindCtrl(parParent, parCtrlName), Object), parCtrlAttributesName, parCtrlAttributesVal)
+        SetCtrlAttributesVal(FindCtrl(parParent, parCtrlName), parCtrlAttributesName, parCtrlAttributesVal)
     End Sub
     Public Shared Sub SetCtrlAttributesVal(ByVal parCtrlName As String, ByVal parCtrlAttributesName As String, ByVal parCtrlAttributesVal As String)
         SetCtrlAttributesVal(Nothing, parCtrlName, parCtrlAttributesName, parCtrlAttributesVal)
