@@ -290,12 +290,10 @@ Public Class ObjCtrlTool
         SetCtrlVal(FindCtrl(parParent, parCtrlName), parCtrlVal)
     End Sub
     Public Shared Sub SetCtrlVal(ByVal parCtrlName As String, ByVal parCtrlVal As Object)
-        Dim tmpCtrl As Object : tmpCtrl = Nothing
-        SetCtrlVal(tmpCtrl, parCtrlName, parCtrlVal)
+        SetCtrlVal(Nothing, parCtrlName, parCtrlVal)
     End Sub
     Public Shared Sub SetCtrlVal(ByRef parObjCol As DataColumn, ByVal parCtrlVal As Object)
-        Dim tmpCtrl As Object : tmpCtrl = Nothing
-        SetCtrlVal(tmpCtrl, parObjCol.ColumnName, parCtrlVal)
+        SetCtrlVal(Nothing, parObjCol.ColumnName, parCtrlVal)
     End Sub
     Public Shared Sub SetCtrlVal(ByRef parCtrl As Object, ByVal parCtrlVal As Object)
         If Not parCtrl Is Nothing Then
@@ -403,8 +401,8 @@ Public Class ObjCtrlTool
             Catch exp As Exception
             End Try
             Try
-                Dim tmpBoolStr As Boolean : tmpBoolStr = parCtrl.Disabled
-                Return IIf(tmpBoolStr, False, True)
+                Dim isDisabled As Boolean = parCtrl.Disabled
+                Return IIf(isDisabled, False, True)
             Catch exp As Exception
             End Try
         End If
