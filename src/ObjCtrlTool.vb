@@ -177,25 +177,15 @@ Public Class ObjCtrlTool
     ''' parent's FindControl are found.
     ''' </summary>
     Public Shared Function FindCtrl(ByVal parCtrlName As String) As Object
-        Dim tmpCtrl As Object
         Dim tmpPage As Page
         tmpPage = CType(HttpContext.Current.Handler, Page)
-        tmpCtrl = tmpPage.FindControl(parCtrlName)
-        If tmpCtrl IsNot Nothing Then
-            Return tmpCtrl
-        End If
-        Return Nothing
+        Return tmpPage.FindControl(parCtrlName)
     End Function
     Public Shared Function FindCtrl(ByVal parParent As Object, ByVal parCtrlName As String) As Object
-        Dim tmpCtrl As Object
         If parParent Is Nothing Then
             parParent = CType(HttpContext.Current.Handler, Page)
         End If
-        tmpCtrl = parParent.FindControl(parCtrlName)
-        If tmpCtrl IsNot Nothing Then
-            Return tmpCtrl
-        End If
-        Return Nothing
+        Return parParent.FindControl(parCtrlName)
     End Function
 
     Public Shared Function GetCtrlToolTip(ByVal parCtrlName As String) As String
