@@ -36,20 +36,20 @@ Public Class DataGridTool
         With parGrid
             ' The grid must already be bound: this expects its first child to be the table, with
             ' the header cells under row Controls(1).
-            Dim tbl As Control = parGrid.Controls(0).Controls(1)
-            For index As Integer = 0 To tbl.Controls.Count - 1
+            Dim ctrlHeaderRow As Control = parGrid.Controls(0).Controls(1)
+            For index As Integer = 0 To ctrlHeaderRow.Controls.Count - 1
                 ' With a column index the loop handles only that cell and then exits; with the
                 ' default -1 every header cell is visited.
                 If parColIndex > -1 Then index = parColIndex
                 Try
                     ' Cells whose first control is not a LinkButton, such as columns without
                     ' sorting, fail the cast and are skipped by the empty Catch.
-                    CType(tbl.Controls(index).Controls(0), LinkButton).Enabled = False
+                    CType(ctrlHeaderRow.Controls(index).Controls(0), LinkButton).Enabled = False
                 Catch ex As Exception
                 End Try
                 If parColIndex > -1 Then Exit For
             Next
-            tbl = Nothing
+            ctrlHeaderRow = Nothing
         End With
 
     End Sub
