@@ -116,22 +116,22 @@ Public Class GridViewTool
                 ByVal myColors As System.Drawing.Color())
         ' myColors.Length is read before any check, so myColors must not be Nothing even when
         ' SelfColor is False. When SelfColor is True it must also hold at least one colour.
-        Dim temp As String = "", cnt As Integer = 0, myObjGridView As WebControls.GridView = parGV, _
+        Dim groupText As String = "", groupRowIdx As Integer = 0, _
             colorNum As Integer = myColors.Length, colorIndex As Integer = 0
-        If myObjGridView Is Nothing = False Then
+        If parGV Is Nothing = False Then
             Dim icount As Integer
             ' Only the first index in RowIndex decides grouping, and all listed columns merge
             ' together. Only adjacent rows with equal trimmed text form a group.
-            For Each mDrv As WebControls.GridViewRow In myObjGridView.Rows
+            For Each mDrv As WebControls.GridViewRow In parGV.Rows
                 If mDrv.RowIndex = 0 Then
-                    temp = mDrv.Cells(RowIndex(0)).Text.Trim
+                    groupText = mDrv.Cells(RowIndex(0)).Text.Trim
 
                     For icount = 0 To RowIndex.Length - 1
                         mDrv.Cells(RowIndex(icount)).RowSpan = 1
                     Next
-                    ' cnt holds the row index of the current group's first row, whose cells carry
-                    ' the growing RowSpan.
-                    cnt = 0
+                    ' groupRowIdx is the row index of the current group's first row, whose cells
+                    ' carry the growing RowSpan.
+                    groupRowIdx = 0
 
                     If SelfColor = True Then
                         mDrv.BackColor = myColors(colorIndex Mod colorNum)
@@ -141,9 +141,9 @@ Public Class GridViewTool
                 If mDrv.RowIndex > 0 Then
                     ' A repeated row lengthens the anchor cell and hides its own cell instead of
                     ' removing it, so cell positions stay unchanged.
-                    If mDrv.Cells(RowIndex(0)).Text.Trim = temp Then
+                    If mDrv.Cells(RowIndex(0)).Text.Trim = groupText Then
                         For icount = 0 To RowIndex.Length - 1
-                            With myObjGridView.Rows(cnt).Cells(RowIndex(icount))
+                            With parGV.Rows(groupRowIdx).Cells(RowIndex(icount))
                                 .RowSpan = .RowSpan + 1
                             End With
                             mDrv.Cells(RowIndex(icount)).Visible = False
@@ -154,11 +154,11 @@ Public Class GridViewTool
                         End If
 
                     Else
-                        temp = mDrv.Cells(RowIndex(0)).Text.Trim
+                        groupText = mDrv.Cells(RowIndex(0)).Text.Trim
                         For icount = 0 To RowIndex.Length - 1
                             mDrv.Cells(RowIndex(icount)).RowSpan = 1
                         Next
-                        cnt = mDrv.RowIndex
+                        groupRowIdx = mDrv.RowIndex
                         If SelfColor = True Then
                             ' colorIndex grows once per group and wraps by Mod. With three
                             ' colours, groups 0 to 4 get colours 0, 1, 2, 0, 1.
