@@ -191,14 +191,11 @@ Public Class GridViewTool
             vals As String(), valtype As Integer, valsinit As String(), _
             vals_oidx As Integer(), vals_rcnt As Integer(), _
             meIdx As Integer()(), _
-            myTable As GridView = gv, dr As GridViewRow
+            dr As GridViewRow
         Try
-            If myTable.Rows Is Nothing = False Then
-                Dim LoopLightColor As Integer = 0, _
-                    ctrllight As String
-
-                vals_oidx = Nothing
-                vals_rcnt = Nothing
+            If gv.Rows Is Nothing = False Then
+                Dim LoopLightColorIdx As Integer = 0, _
+                    ctrlType As String
 
                 ' Each array has one slot more than there are listed columns, because VB array
                 ' sizes are given as upper bounds.
@@ -206,7 +203,7 @@ Public Class GridViewTool
                 vals = New String(columnidx.Length) {}
                 vals_oidx = New Integer(columnidx.Length) {}
                 vals_rcnt = New Integer(columnidx.Length) {}
-                meIdx = New Integer(myTable.Rows.Count)() {}
+                meIdx = New Integer(gv.Rows.Count)() {}
 
                 For i = 0 To columnidx.Length
                     ' Seeding with "Init..." makes the first row start a new run in every column,
@@ -225,7 +222,7 @@ Public Class GridViewTool
                     Next
                 Next
 
-                For Each dr In myTable.Rows
+                For Each dr In gv.Rows
                     ridx = dr.RowIndex
 
                     For cidx = 0 To columnidx.Length - 1
@@ -243,11 +240,11 @@ Public Class GridViewTool
                         ' Other control types are reported in the response and compared as empty.
                         If String.IsNullOrEmpty(vals(cidx)) Then
                             ' 如果直接寫在欄位內，會形成label
-                            ctrllight = dr.Cells(columnidx(cidx)).Controls(0).GetType.ToString
-                            If ctrllight = "Label" OrElse ctrllight = "System.Web.UI.WebControls.Label" Then
+                            ctrlType = dr.Cells(columnidx(cidx)).Controls(0).GetType.ToString
+                            If ctrlType = "Label" OrElse ctrlType = "System.Web.UI.WebControls.Label" Then
                                 valtype = 1
                                 vals(cidx) = CType(dr.Cells(columnidx(cidx)).Controls(0), System.Web.UI.WebControls.Label).Text
-                            ElseIf ctrllight = "LiteralControl" OrElse ctrllight = "System.Web.UI.LiteralControl" Then
+                            ElseIf ctrlType = "LiteralControl" OrElse ctrlType = "System.Web.UI.LiteralControl" Then
                                 valtype = 2
                                 vals(cidx) = CType(dr.Cells(columnidx(cidx)).Controls(1), System.Web.UI.WebControls.Label).Text
                             Else
@@ -285,30 +282,30 @@ Public Class GridViewTool
                                     If IsShowTxt Then
                                         HttpContext.Current.Response.Write("合併: 第" & vals_oidx(cidx) & "列/第" & meIdx(vals_oidx(cidx))(cidx) & "欄為 " & vals_rcnt(cidx) & " ridx: " & ridx & " cidx: " & cidx & " 新: s" & valsinit(cidx) & "<br>")
                                     End If
-                                    myTable.Rows(vals_oidx(cidx)).Cells(meIdx(vals_oidx(cidx))(cidx)).RowSpan = vals_rcnt(cidx)
+                                    gv.Rows(vals_oidx(cidx)).Cells(meIdx(vals_oidx(cidx))(cidx)).RowSpan = vals_rcnt(cidx)
                                     For s = vals_oidx(cidx) + 1 To ridx - 1
                                         If IsShowTxt Then
                                             HttpContext.Current.Response.Write("移除: 第" & s & " 列/第" & meIdx(s)(cidx) & "欄<br>")
                                         End If
-                                        myTable.Rows(s).Cells.RemoveAt(meIdx(s)(cidx))
+                                        gv.Rows(s).Cells.RemoveAt(meIdx(s)(cidx))
                                         For tidx = cidx + 1 To UBound(columnidx)
                                             meIdx(s)(tidx) -= 1
                                         Next
                                     Next
                                     Try
                                         If isLoopColor = True And cidx = 0 Then
-                                            myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)).Attributes.Add("rspannum", LoopLightColor)
-                                            Call ObjCtrlTool.SetCtrlAttributesVal(myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)), "style", "background-color: " & GetLoopLightColor()(LoopLightColor Mod GetLoopLightColor().Length) & ";")
+                                            gv.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)).Attributes.Add("rspannum", LoopLightColorIdx)
+                                            Call ObjCtrlTool.SetCtrlAttributesVal(gv.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)), "style", "background-color: " & GetLoopLightColor()(LoopLightColorIdx Mod GetLoopLightColor().Length) & ";")
                                         End If
                                     Catch ex As Exception
                                         HttpContext.Current.Response.Write("<font color=red>超出索引範圍: cidx: " & cidx & " columnidx(cidx): " & columnidx(cidx) & "</font><br/>")
                                     End Try
 
                                 End If
-                                ' LoopLightColor counts the runs of the first column and picks the
-                                ' colour for each.
+                                ' LoopLightColorIdx counts the runs of the first column and picks
+                                ' the colour for each.
                                 If cidx = 0 Then
-                                    LoopLightColor += 1
+                                    LoopLightColorIdx += 1
                                 End If
 
                                 ' The current row becomes the anchor of the next run.
@@ -327,12 +324,12 @@ Public Class GridViewTool
                             If IsShowTxt Then
                                 HttpContext.Current.Response.Write("合併: 第" & vals_oidx(cidx) & "列/第" & meIdx(vals_oidx(cidx))(cidx) & "欄為 " & vals_rcnt(cidx) & " ridx: " & ridx & " cidx: " & cidx & " 新: s" & valsinit(cidx) & "<br>")
                             End If
-                            myTable.Rows(vals_oidx(cidx)).Cells(meIdx(vals_oidx(cidx))(cidx)).RowSpan = vals_rcnt(cidx)
+                            gv.Rows(vals_oidx(cidx)).Cells(meIdx(vals_oidx(cidx))(cidx)).RowSpan = vals_rcnt(cidx)
                             For s = vals_oidx(cidx) + 1 To ridx
                                 If IsShowTxt Then
                                     HttpContext.Current.Response.Write("移除: 第" & s & " 列/第" & meIdx(s)(cidx) & "欄<br>")
                                 End If
-                                myTable.Rows(s).Cells.RemoveAt(meIdx(s)(cidx))
+                                gv.Rows(s).Cells.RemoveAt(meIdx(s)(cidx))
                                 For tidx = cidx + 1 To UBound(columnidx)
                                     meIdx(s)(tidx) -= 1
                                 Next
@@ -340,9 +337,9 @@ Public Class GridViewTool
                         End If
 
                         If isLoopColor = True And cidx = 0 Then
-                            myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)).Attributes.Add("rspannum", LoopLightColor)
+                            gv.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)).Attributes.Add("rspannum", LoopLightColorIdx)
 
-                            Call ObjCtrlTool.SetCtrlAttributesVal(myTable.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)), "style", "background-color: " & GetLoopLightColor()(LoopLightColor Mod GetLoopLightColor().Length) & ";")
+                            Call ObjCtrlTool.SetCtrlAttributesVal(gv.Rows(vals_oidx(cidx)).Cells(columnidx(cidx)), "style", "background-color: " & GetLoopLightColor()(LoopLightColorIdx Mod GetLoopLightColor().Length) & ";")
                         End If
 
                     Next
