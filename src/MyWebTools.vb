@@ -96,7 +96,7 @@ Public Class ScriptTool
             '腳本鍵
             Dim veriScriptKey As String = "close"
             If (Not .IsStartupScriptRegistered(objPage.GetType, veriScriptKey)) Then
-                Dim veriScriptTxt As String = "alert('" & HttpUtility.JavaScriptStringEncode(Convert.ToString(parMsgTxt)) & "');" & _
+                Dim veriScriptTxt As String = "alert('" & HttpUtility.JavaScriptStringEncode(parMsgTxt) & "');" & _
                 "window.opener = null;" & _
                 "window.open('','_self');" & _
                 "window.close();"

@@ -291,7 +291,7 @@ Public Class ObjCtrlTool
                 Try
                     ' Concatenating with "" turns Nothing into an empty string, so the checks
                     ' below never see Nothing.
-                    Dim tmpBoolStr As String : tmpBoolStr = (parCtrlVal & "").ToString
+                    Dim tmpBoolStr As String = parCtrlVal & ""
                     ' "True" or "false" in any case is assigned as is. Anything else is read as an
                     ' integer: "1" or "7" checks the box, while "0", "-3", "yes" or "" unchecks
                     ' it, because a failed TryParse leaves 0.
